@@ -10,6 +10,8 @@ Imports Microsoft.Office.Tools.Ribbon
 Partial Friend NotInheritable Class Globals
 
     Private Shared _factory As Global.Microsoft.Office.Tools.Excel.ApplicationFactory
+    Private Shared _ThisAddIn As Global.DralaRix.ThisAddIn
+    Private Shared _ThisRibbonCollection As ThisRibbonCollection
 
     Private Sub New()
         MyBase.New()
