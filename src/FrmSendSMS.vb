@@ -1252,20 +1252,20 @@ Public Class FrmSendSMS
         End Try
     End Sub
 
-    Private Sub optRows_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub optRows_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles optRows.CheckedChanged
         txtStartRow.Enabled = False
         txtEndRow.Enabled = False
         txtRows.Enabled = True
     End Sub
 
 
-    Private Sub optRowRange_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub optRowRange_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles optRowRange.CheckedChanged
         txtStartRow.Enabled = True
         txtEndRow.Enabled = True
         txtRows.Enabled = False
     End Sub
 
-    Private Sub cmbMobileNumbersCell_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cmbMobileNumbersCell_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbMobileNumbersCell.SelectedIndexChanged
         If oApp IsNot Nothing Then
             oApp.ActiveWorkbook.ActiveSheet.Columns(Me.cmbMobileNumbersCell.Text).Select()
         End If
@@ -1355,8 +1355,8 @@ Public Class FrmSendSMS
         If InStr(1, strResponse, "|SenderIDs_Data|") Then
             Dim aryMsgNames2() As String = Split(strResponse, "|SenderIDs_Data|")
             Dim aryMsgNames3() As String = Split(aryMsgNames2(1), "|sid|")
-
-
+            ' The template part above has listed them already.
+            Combo_SenderID.Items.Clear()
             For intCntr = 0 To UBound(aryMsgNames3) - 1
                 Combo_SenderID.Items.Add(Replace(aryMsgNames3(intCntr), "|sid|", ""))
             Next
@@ -1581,7 +1581,10 @@ Public Class FrmSendSMS
             End Select
 
             If strResponse = "Successfully Deleted!!!" Then
-                combo_display_MsgNames.Items.Remove(combo_display_MsgNames.SelectedItem)
+                ' The texts keep the same order as the names.
+                Dim intIndex As Integer = combo_display_MsgNames.SelectedIndex
+                msg_Text_Template = msg_Text_Template.Where(Function(strText, i) i <> intIndex).ToArray()
+                combo_display_MsgNames.Items.RemoveAt(intIndex)
             End If
 
             MsgBox(strResponse, MsgBoxStyle.Information, "SelvaLia.com")
@@ -1645,6 +1648,8 @@ Public Class FrmSendSMS
 
     End Sub
     Private Sub combo_display_MsgNames_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles combo_display_MsgNames.SelectedIndexChanged
+        ' Deleting the picked name leaves nothing selected.
+        If combo_display_MsgNames.SelectedIndex < 0 Then Exit Sub
         txtMsg1.Text = msg_Text_Template(combo_display_MsgNames.SelectedIndex)
         btn_DeleteMsg.Visible = True
     End Sub

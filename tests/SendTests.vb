@@ -1,0 +1,233 @@
+Imports Xunit
+
+''' <summary>Send SMS from the sheet, its options, templates, merge columns and mistakes (jobs 7 to 12, 17), and the delivery report (job 13).</summary>
+Public Class SendTests
+    Inherits ExcelTest
+
+    Private Shared ReadOnly Sheet() As String = {"Name,Mobile,City", "Anna,919876500001,Pune", "Bob,,Delhi", "Cara,919876500003,Goa", "Dev,919876500004,Agra", "Eve,919876500005,Pune"}
+    Private ReadOnly sent As Integer = Gateway.Messages.Count
+
+    ''' <summary>Opens the sheet, logs in and opens Send SMS from the ribbon, with the mobile numbers in column B.</summary>
+    Private Function OpenSendSms(Optional ByVal lines() As String = Nothing) As Form
+        OpenSheet(If(lines, Sheet))
+        SignIn()
+        Button("Send Sms", "Tool Bar").PerformClick()
+        Dim f As Form = Application.OpenForms.Cast(Of Form).Single(Function(x) x.Name = "FrmSendSMS")
+        Control(f, "cmbMobileNumbersCell").Text = "B"
+        Return f
+    End Function
+
+    Private Shared Sub SetRows(ByVal f As Form, ByVal startRow As String, ByVal endRow As String)
+        Control(f, "txtStartRow").Text = startRow
+        Control(f, "txtEndRow").Text = endRow
+    End Sub
+
+    Private Shared Sub Check(ByVal f As Form, ByVal name As String)
+        Dim box As Object = Control(f, name)
+        box.Checked = True
+    End Sub
+
+    Private Function Received() As IEnumerable(Of String)
+        Return Gateway.Messages.Skip(sent).Select(Function(m) m.Number & ":" & m.Text)
+    End Function
+
+    Private Function LastPost() As KeyValuePair(Of String, Dictionary(Of String, String))
+        Return Gateway.Requests.Last()
+    End Function
+
+    <Fact>
+    Public Sub RowRangeSendsEachNumberItsOwnTextAndTakesTheCredits()
+        Dim f As Form = OpenSendSms()
+        Dim before As Integer = Gateway.Accounts("demo").Credits
+        SetRows(f, "2", "4")
+        Control(f, "txtMsg1").Text = "Hello #A# of #C#"
+        Assert.Equal({"2 SMS Messages Sent"}, Drive(Sub() Click(f, "cmdSend"), Msg()))
+        Assert.Equal({"919876500001:Hello Anna of Pune", "919876500003:Hello Cara of Goa"}, Received())
+        Assert.Equal(before - 2, Gateway.Accounts("demo").Credits)
+        Assert.Equal({"SaveExcelData_v2.asp", "N", "0"}, {LastPost().Key, LastPost().Value("tos"), LastPost().Value("IsConcatSMS")})
+    End Sub
+
+    <Fact>
+    Public Sub RowsListSendsOnlyThoseRows()
+        Dim f As Form = OpenSendSms()
+        Check(f, "optRows")
+        Assert.True(Control(f, "txtRows").Enabled)
+        Assert.False(Control(f, "txtStartRow").Enabled)
+        Control(f, "txtRows").Text = "2-3,5"
+        Control(f, "txtMsg1").Text = "Hi #A#"
+        Assert.Equal({"2 SMS Messages Sent"}, Drive(Sub() Click(f, "cmdSend"), Msg()))
+        Assert.Equal({"919876500001:Hi Anna", "919876500004:Hi Dev"}, Received())
+    End Sub
+
+    <Fact>
+    Public Sub SelectAllSendsEveryNumberOfTheSheetAsFlash()
+        Dim f As Form = OpenSendSms()
+        Check(f, "SelectAllRadio")
+        Check(f, "FlashCheckBox")
+        Control(f, "txtMsg1").Text = "All hands"
+        Assert.Equal({"4 SMS Messages Sent"}, Drive(Sub() Click(f, "cmdSend"), Msg()))
+        Assert.Equal({"919876500001", "919876500003", "919876500004", "919876500005"}, Gateway.Messages.Skip(sent).Select(Function(m) m.Number))
+        Assert.All(Gateway.Messages.Skip(sent), Sub(m) Assert.Equal("FLASH", m.Type))
+    End Sub
+
+    <Fact>
+    Public Sub OverOneHundredSixtyCharactersAsksFirstAndSendsAsLong()
+        Dim f As Form = OpenSendSms()
+        SetRows(f, "2", "2")
+        Control(f, "txtMsg1").Text = New String("x"c, 170)
+        Assert.Equal(0, Drive(Sub() Click(f, "cmdSend"), Msg("Cancel")).Count - 1)
+        Assert.Empty(Received())
+        Dim before As Integer = Gateway.Accounts("demo").Credits
+        Assert.Equal("1 SMS Messages Sent", Drive(Sub() Click(f, "cmdSend"), Msg("OK"), Msg()).Last())
+        Assert.Equal("1", LastPost().Value("IsConcatSMS"))
+        Assert.Equal(before - 2, Gateway.Accounts("demo").Credits)
+    End Sub
+
+    <Fact>
+    Public Sub OverOneThousandNumbersGoToTheBulkPage()
+        Dim lines As New List(Of String) From {"Name,Mobile"}
+        For i As Integer = 1 To 1001
+            lines.Add("N" & i & "," & (919800000000L + i))
+        Next
+        Dim f As Form = OpenSendSms(lines.ToArray())
+        Gateway.Accounts("demo").Credits += 1001
+        SetRows(f, "2", "1002")
+        Control(f, "txtMsg1").Text = "Bulk"
+        Assert.Equal({"1001 SMS Messages Sent"}, Drive(Sub() Click(f, "cmdSend"), Msg()))
+        Assert.Equal("SaveBulkSMS.aspx", LastPost().Key)
+        Assert.Equal(1001, Received().Count())
+    End Sub
+
+    <Fact>
+    Public Sub ChosenSenderIdIsSent()
+        Gateway.Accounts("demo").Templates.Add(New KeyValuePair(Of String, String)("greeting", "Hello"))
+        Dim f As Form = OpenSendSms()
+        Dim senders As ComboBox = CType(Control(f, "Combo_SenderID"), ComboBox)
+        Assert.Equal({"SELVAL", "DRALAX"}, senders.Items.Cast(Of String))
+        senders.SelectedItem = "DRALAX"
+        SetRows(f, "2", "2")
+        Control(f, "txtMsg1").Text = "From us"
+        Drive(Sub() Click(f, "cmdSend"), Msg())
+        Assert.Equal("DRALAX", Gateway.Messages.Last().SenderId)
+    End Sub
+
+    <Fact>
+    Public Sub PreviewShowsEachNumberAndTextAndSendsOnlyOnItsGoAhead()
+        Dim f As Form = OpenSendSms()
+        SetRows(f, "2", "4")
+        Check(f, "chk_preview_send")
+        Control(f, "txtMsg1").Text = "Dear #A#"
+        Dim previewed As New List(Of String)
+        Dim cancel = Answering("frmPreviewSMS", Sub(p)
+                                                    previewed.AddRange(CType(Control(p, "lstPreview"), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text & ":" & i.SubItems(1).Text))
+                                                    Click(p, "cmdCancel")
+                                                End Sub)
+        Dim posts As Integer = Gateway.Requests.Count
+        Drive(Sub() Click(f, "cmdSend"), cancel)
+        Assert.Equal({"919876500001:Dear Anna", "919876500003:Dear Cara"}, previewed)
+        Assert.Equal(posts, Gateway.Requests.Count)
+        Assert.Equal({"2 SMS Messages Sent"}, Drive(Sub() Click(f, "cmdSend"), Answering("frmPreviewSMS", Sub(p) Click(p, "cmdSend")), Msg()))
+        Assert.Equal(previewed, Received())
+    End Sub
+
+    <Fact>
+    Public Sub UnicodeTextIsAskedAboutAndArrivesDecoded()
+        Dim f As Form = OpenSendSms()
+        SetRows(f, "2", "4")
+        Control(f, "txtMsg1").Text = "नमस्ते #A#, स्वागत"
+        Dim shown = Drive(Sub() Click(f, "cmdSend"), Msg("OK"), Msg())
+        Assert.Equal({"Message is considering language SMS Send Anyway", "2 SMS Messages Sent"}, shown)
+        Assert.Equal({"919876500001:नमस्ते Anna, स्वागत", "919876500003:नमस्ते Cara, स्वागत"}, Received())
+        Assert.Equal({"Save_UnicodeExcelData_v1.asp", "Unicode"}, {LastPost().Key, Gateway.Messages.Last().Type})
+    End Sub
+
+    <Fact>
+    Public Sub ScheduledSmsIsHeldByTheGatewayUntilDue()
+        Dim f As Form = OpenSendSms()
+        SetRows(f, "2", "4")
+        Control(f, "txtMsg1").Text = "Later #A#"
+        Check(f, "chkSetScheduler")
+        Control(f, "txt_SchedulerName").Text = "Reminder"
+        Dim due As Date = Today.AddDays(2).AddHours(10)
+        CType(Control(f, "combo_year"), ComboBox).SelectedIndex = due.Year - Today.Year
+        CType(Control(f, "combo_month"), ComboBox).SelectedIndex = due.Month - 1
+        CType(Control(f, "combo_dd"), ComboBox).SelectedIndex = due.Day - 1
+        CType(Control(f, "combo_Times"), ComboBox).SelectedItem = "10:00 AM"
+        Dim scheduled As Integer = Gateway.Schedule.Count
+        Dim shown = Drive(Sub() Click(f, "cmdSend"), Msg("Yes"), Msg())
+        Assert.Equal("2 SMS(s) Scheduled Successfully. Credits will be deducted at the time of sending SMS!!!", shown.Last())
+        Assert.Empty(Received())
+        Dim held = Gateway.Schedule.Skip(scheduled).ToList()
+        Assert.Equal({"919876500001:Later Anna", "919876500003:Later Cara"}, held.Select(Function(s) s.Message.Number & ":" & s.Message.Text))
+        Assert.All(held, Sub(s) Assert.InRange(s.Due, due.AddMinutes(-1), due.AddMinutes(1)))
+        Assert.All(held, Sub(s) Assert.Equal("Reminder", s.Title))
+    End Sub
+
+    <Fact>
+    Public Sub TemplatesAreSavedPickedAndDeleted()
+        Dim f As Form = OpenSendSms()
+        Gateway.Accounts("demo").Templates.Clear()
+        For Each template As String In {"first", "second"}
+            Control(f, "txtMsg1").Text = "Text of " & template
+            Check(f, "SaveMsgChkBox")
+            Control(f, "txt_MsgName").Text = template
+            Assert.Equal({"Message '" & template & "' saved successfully"}, Drive(Sub() Click(f, "SaveMsgBtn"), Msg()))
+        Next
+        f.Dispose()
+        f = OpenSendSms()
+        Dim names As ComboBox = CType(Control(f, "combo_display_MsgNames"), ComboBox)
+        Assert.Equal({"first", "second"}, names.Items.Cast(Of String))
+        names.SelectedItem = "first"
+        Assert.Equal("Text of first", Control(f, "txtMsg1").Text)
+        Assert.Equal({"Do You Really Want To Delete 'first'", "Successfully Deleted!!!"}, Drive(Sub() Click(f, "btn_DeleteMsg"), Msg("Yes"), Msg()))
+        Assert.Equal({"second"}, names.Items.Cast(Of String))
+        Assert.Equal({"second"}, Gateway.Accounts("demo").Templates.Select(Function(t) t.Key))
+        names.SelectedItem = "second"
+        Assert.Equal("Text of second", Control(f, "txtMsg1").Text)
+    End Sub
+
+    <Fact>
+    Public Sub MergeColumnIsInsertedAtTheCursor()
+        Dim f As Form = OpenSendSms()
+        Dim message As TextBox = CType(Control(f, "txtMsg1"), TextBox)
+        message.Text = "Dear , hi"
+        message.SelectionStart = 5
+        CType(Control(f, "lstExcelCells"), ListBox).SelectedIndex = 2
+        Click(f, "cmdAddCellToSMS")
+        Assert.Equal("Dear #C#, hi", message.Text)
+        Assert.Equal("C", Host.Application.ActiveSheet.SelectedColumn)
+        CType(Control(f, "cmbMobileNumbersCell"), ComboBox).SelectedIndex = 0
+        Assert.Equal("A", Host.Application.ActiveSheet.SelectedColumn)
+    End Sub
+
+    <Fact>
+    Public Sub MistakesAreRefusedWithTheirMessages()
+        SignIn()
+        Assert.Equal({"Work book does not exit. Please check"}, Drive(AddressOf Button("Send SMS").PerformClick, Msg()))
+        Dim f As Form = OpenSendSms()
+        Dim posts As Integer = Gateway.Requests.Count
+        SetRows(f, "2", "4")
+        Assert.Equal({"Please enter message"}, Drive(Sub() Click(f, "cmdSend"), Msg()))
+        Control(f, "txtMsg1").Text = "Hi"
+        SetRows(f, "two", "4")
+        Assert.Equal({"Start row should be numeric only"}, Drive(Sub() Click(f, "cmdSend"), Msg()))
+        SetRows(f, "4", "2")
+        Assert.Equal({"End row should be greater than Start row"}, Drive(Sub() Click(f, "cmdSend"), Msg()))
+        Assert.Equal(posts, Gateway.Requests.Count)
+    End Sub
+
+    <Fact>
+    Public Sub DeliveryReportIsWrittenIntoANewSheet()
+        Dim f As Form = OpenSendSms()
+        SetRows(f, "4", "5")
+        Control(f, "txtMsg1").Text = "Report #A#"
+        Drive(Sub() Click(f, "cmdSend"), Msg())
+        Dim count As Integer = Gateway.Messages.Where(Function(m) m.User = "demo").Count()
+        Dim shown = Drive(AddressOf Button("Delivery Report", "Tool Bar").PerformClick, Answering("FrmDR", Sub(d) Click(d, "cmdGetReport")), Msg())
+        Assert.Equal({count & " delivery report(s) written to the sheet 'Delivery Report'"}, shown)
+        Assert.Equal({"Mobile Number", "Message", "Sender ID", "Status", "Time"}, {Cell("A1"), Cell("B1"), Cell("C1"), Cell("D1"), Cell("E1")})
+        Assert.Equal({"919876500003", "Report Cara", "Delivered"}, {Cell("A" & count), Cell("B" & count), Cell("D" & count)})
+        Assert.Equal({"919876500004", "Report Dev", "Delivered"}, {Cell("A" & count + 1), Cell("B" & count + 1), Cell("D" & count + 1)})
+        Assert.Null(Cell("A" & count + 2))
+    End Sub
+End Class
