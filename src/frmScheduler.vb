@@ -189,16 +189,17 @@ Public Class frmScheduler
         If (MsgBox("Are You Sure You Want To Set Scheculer On " + Chr(10) + "'" + strNewDate + "'", MsgBoxStyle.YesNo Or MsgBoxStyle.Information, "www.selvalia.com") = MsgBoxResult.No) Then
             Exit Sub
         End If
-        Dim previousId As Integer
+        Dim previousId As String
 
 
         Dim items As ListView.SelectedListViewItemCollection
         items = listScheduledData.SelectedItems
 
-        ' With several rows selected, the last one wins. With none selected, previousId stays 0.
+        ' With several rows selected, the last one wins; its IDs go as the row holds them, comma-joined.
+        ' With none selected, previousId stays empty.
         ' The row text changes here, before the gateway replies.
         For Each item In items
-            previousId = CInt(item.SubItems(3).Text)
+            previousId = item.SubItems(3).Text
             item.SubItems(2).Text = CDate(combo_month.Text + "/" + combo_dd.Text + "/" + combo_year.Text + " " + combo_Times.Text).ToString("dddd dd MMM yyyy hh:mm tt")
         Next
 
@@ -380,7 +381,7 @@ Public Class frmScheduler
         For Each item In items
             prevschedulerTitle = item.SubItems(0).Text
             _PrevDate = CDate(item.SubItems(2).Text)
-            prevNoOfSMS = CInt(item.SubItems(3).Text)
+            prevNoOfSMS = CInt(item.SubItems(1).Text)
             combo_dd.SelectedIndex = DatePart(DateInterval.Day, _PrevDate) - 1
             combo_month.SelectedIndex = Month(_PrevDate) - 1
             For count As Integer = 0 To combo_Times.Items.Count - 1
@@ -410,13 +411,13 @@ Public Class frmScheduler
         Dim items As ListView.SelectedListViewItemCollection
         items = listScheduledData.SelectedItems
         Dim schedulerTitle As String = Nothing
-        Dim schedulerID As Integer
+        Dim schedulerID As String
         Dim item As ListViewItem
-        ' With several rows selected, only the last one's title and ID are used.
+        ' With several rows selected, only the last one's title and comma-joined IDs are used.
         For Each item In items
 
             schedulerTitle = item.SubItems(0).Text
-            schedulerID = CInt(item.SubItems(3).Text)
+            schedulerID = item.SubItems(3).Text
 
         Next
 

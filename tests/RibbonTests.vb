@@ -72,6 +72,19 @@ Public Class RibbonTests
     End Sub
 
     <Fact>
+    Public Sub InteractiveDemoHandsItsAddressToExplorer()
+        Dim log As String = IO.Path.Combine(IO.Path.GetTempPath(), "explorer.log")
+        IO.File.Delete(log)
+        Environment.SetEnvironmentVariable("PATH", IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs")) & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Button("Interactive Demo").PerformClick()
+        Dim waited As Stopwatch = Stopwatch.StartNew()
+        Do Until IO.File.Exists(log) OrElse waited.ElapsedMilliseconds > 10000
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.Equal("explorer: http://www.sms-gateway.example/Excel_Demos/excel-demo.swf", IO.File.ReadAllText(log).Trim())
+    End Sub
+
+    <Fact>
     Public Sub RibbonXmlIsTheEmbeddedResource()
         Dim xml As String = New DralaRix.Ribbon().GetCustomUI("Microsoft.Excel.Workbook")
         Assert.Contains("onLoad=""Ribbon_Load""", xml)

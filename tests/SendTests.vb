@@ -27,6 +27,21 @@ Public Class SendTests
         box.Checked = True
     End Sub
 
+    ''' <summary>Picks this date and time in the year, month, day and time lists of a form.</summary>
+    Private Shared Sub SetDate(ByVal f As Form, ByVal due As Date)
+        CType(Control(f, "combo_year"), ComboBox).SelectedIndex = due.Year - Today.Year
+        CType(Control(f, "combo_month"), ComboBox).SelectedIndex = due.Month - 1
+        CType(Control(f, "combo_dd"), ComboBox).SelectedIndex = due.Day - 1
+        CType(Control(f, "combo_Times"), ComboBox).SelectedItem = due.ToString("hh:mm tt")
+    End Sub
+
+    Private Shared Function Schedule(ByVal f As Form, ByVal title As String, ByVal due As Date) As List(Of String)
+        Check(f, "chkSetScheduler")
+        Control(f, "txt_SchedulerName").Text = title
+        SetDate(f, due)
+        Return Drive(Sub() Click(f, "cmdSend"), Msg("Yes"), Msg())
+    End Function
+
     Private Function Received() As IEnumerable(Of String)
         Return Gateway.Messages.Skip(sent).Select(Function(m) m.Number & ":" & m.Text)
     End Function
@@ -146,21 +161,36 @@ Public Class SendTests
         Dim f As Form = OpenSendSms()
         SetRows(f, "2", "4")
         Control(f, "txtMsg1").Text = "Later #A#"
-        Check(f, "chkSetScheduler")
-        Control(f, "txt_SchedulerName").Text = "Reminder"
         Dim due As Date = Today.AddDays(2).AddHours(10)
-        CType(Control(f, "combo_year"), ComboBox).SelectedIndex = due.Year - Today.Year
-        CType(Control(f, "combo_month"), ComboBox).SelectedIndex = due.Month - 1
-        CType(Control(f, "combo_dd"), ComboBox).SelectedIndex = due.Day - 1
-        CType(Control(f, "combo_Times"), ComboBox).SelectedItem = "10:00 AM"
         Dim scheduled As Integer = Gateway.Schedule.Count
-        Dim shown = Drive(Sub() Click(f, "cmdSend"), Msg("Yes"), Msg())
+        Dim shown = Schedule(f, "Reminder", due)
         Assert.Equal("2 SMS(s) Scheduled Successfully. Credits will be deducted at the time of sending SMS!!!", shown.Last())
         Assert.Empty(Received())
         Dim held = Gateway.Schedule.Skip(scheduled).ToList()
         Assert.Equal({"919876500001:Later Anna", "919876500003:Later Cara"}, held.Select(Function(s) s.Message.Number & ":" & s.Message.Text))
         Assert.All(held, Sub(s) Assert.InRange(s.Due, due.AddMinutes(-1), due.AddMinutes(1)))
         Assert.All(held, Sub(s) Assert.Equal("Reminder", s.Title))
+    End Sub
+
+    <Fact>
+    Public Sub SchedulerMovesAndDeletesABatchOfSeveralNumbers()
+        Dim f As Form = OpenSendSms()
+        SetRows(f, "2", "4")
+        Control(f, "txtMsg1").Text = "Batch"
+        Schedule(f, "Batch two", Today.AddDays(2).AddHours(9))
+        Dim ids() As Integer = Gateway.Schedule.Where(Function(s) s.Title = "Batch two").Select(Function(s) s.Id).ToArray()
+        Button("Scheduler").PerformClick()
+        Dim scheduler As Form = Application.OpenForms.Cast(Of Form).Single(Function(x) x.Name = "frmScheduler")
+        Dim row As ListViewItem = CType(Control(scheduler, "listScheduledData"), ListView).Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "Batch two")
+        Assert.Equal({"2", String.Join(",", ids)}, {row.SubItems(1).Text, row.SubItems(3).Text})
+        row.Selected = True
+        Dim moved As Date = Today.AddDays(3).AddHours(11)
+        SetDate(scheduler, moved)
+        Assert.Equal("Scheduler updated for 2 SMS(s)", Drive(Sub() Click(scheduler, "btn_save"), Msg("Yes"), Msg()).Last())
+        Assert.All(Gateway.Schedule.Where(Function(s) ids.Contains(s.Id)), Sub(s) Assert.InRange(s.Due, moved.AddMinutes(-1), moved.AddMinutes(1)))
+        Assert.Equal("Successfully deleted 2 scheduled SMS(s)", Drive(Sub() Click(scheduler, "DeleteScheduler"), Msg("Yes"), Msg()).Last())
+        Assert.Empty(Gateway.Schedule.Where(Function(s) ids.Contains(s.Id)))
+        Assert.DoesNotContain(row, CType(Control(scheduler, "listScheduledData"), ListView).Items.Cast(Of ListViewItem))
     End Sub
 
     <Fact>
