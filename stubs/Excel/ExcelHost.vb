@@ -117,6 +117,8 @@ Public Class ExcelWindow
 
     ''' <summary>Shows each button's Enabled state and the active sheet as it is now.</summary>
     Private Sub ShowState()
+        ' Under Mono a modal form that disposes itself (as FrmLogin does) leaves this window disabled.
+        Enabled = True
         For Each pair As KeyValuePair(Of Button, RibbonButton) In buttons
             pair.Key.Enabled = pair.Value.Enabled
         Next
