@@ -90,7 +90,7 @@ Public Class SendTests
         Dim f As Form = OpenSendSms()
         SetRows(f, "2", "2")
         Control(f, "txtMsg1").Text = New String("x"c, 170)
-        Assert.Equal(0, Drive(Sub() Click(f, "cmdSend"), Msg("Cancel")).Count - 1)
+        Assert.StartsWith("SMS message contains more than 160 characters for the row(2)", Assert.Single(Drive(Sub() Click(f, "cmdSend"), Msg("Cancel"))))
         Assert.Empty(Received())
         Dim before As Integer = Gateway.Accounts("demo").Credits
         Assert.Equal("1 SMS Messages Sent", Drive(Sub() Click(f, "cmdSend"), Msg("OK"), Msg()).Last())
