@@ -159,6 +159,7 @@ Public Class FrmSendSMS
                                         If MessageBox.Show("Message is Sending as English SMS Send AnyWay", "English Sms", MessageBoxButtons.OKCancel, MessageBoxIcon.None, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.OK Then
                                             blnLang = False
                                         Else
+                                            Me.Cursor = Cursors.Default
                                             Exit Function
                                         End If
                                     End If
@@ -325,7 +326,7 @@ Public Class FrmSendSMS
                     Dim postStr As Object = "mobilenumber=" & MobilNumbrStrng_Time.ToString
                     postStr = postStr & "&message=" & HttpUtility.UrlEncode(Msg_Text)
                     postStr = postStr & "&MMCellData=" & HttpUtility.UrlEncode(MsgData)
-                    postStr = postStr & "&user=" & Trim(gstrSMSUserName)
+                    postStr = postStr & "&user=" & HttpUtility.UrlEncode(Trim(gstrSMSUserName))
                     postStr = postStr & "&passwd=" & HttpUtility.UrlEncode(Trim(gstrSMSPasswd))
 
                     postStr = postStr & "&ver=1.0"
@@ -749,6 +750,7 @@ Public Class FrmSendSMS
                     objfrmDisplay.Dispose()
                     SendUnicodeSMS = True
                 Else
+                    strMsg = "0 SMS Messages Sent"
                     SendUnicodeSMS = True
                 End If
 
@@ -764,6 +766,7 @@ Public Class FrmSendSMS
 
         Catch exp As Exception
             Me.Cursor = Cursors.Default
+            MsgBox(exp.ToString)
             SendUnicodeSMS = False
         Finally
             objfrmDisplay.Dispose()
@@ -1323,7 +1326,7 @@ Public Class FrmSendSMS
         Dim objClsPostInfo As New ClsPostInfo(gstrServer, gintPort)
         Dim intCntr As Integer
         PostStr = "getMsg=Yes"
-        PostStr = PostStr & "&user=" & Trim(gstrSMSUserName)
+        PostStr = PostStr & "&user=" & HttpUtility.UrlEncode(Trim(gstrSMSUserName))
         PostStr = PostStr & "&passwd=" & HttpUtility.UrlEncode(Trim(gstrSMSPasswd))
         PostStr = PostStr & "&ver=1.3"
         strResponse = objClsPostInfo.PostInfo("SMS_Excel_1/SaveUserMessageExcel07.asp", PostStr)
@@ -1393,7 +1396,7 @@ Public Class FrmSendSMS
                 Case Else
                     strMsg1 = strResponse
             End Select
-
+            MsgBox(strMsg1, MsgBoxStyle.Information, "SelvaLia.com")
         End If
         btn_getTemplates.Visible = False
         btn_DeleteMsg.Visible = False
@@ -1494,9 +1497,9 @@ Public Class FrmSendSMS
     End Sub
 
     Private Sub combo_dd_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles combo_dd.SelectedIndexChanged
-        If combo_year.Text <> "" And combo_month.Text <> "" And combo_dd.SelectedIndex = DatePart(DateInterval.Day, Now) Then
-            For i As Integer = 0 To combo_Times.Items.Count
-                If CDate(combo_Times.Items(i)) > CDate(Format(Now, "hh:mm AM/PM")) Then
+        If combo_year.Text <> "" And combo_month.Text <> "" And combo_dd.SelectedIndex = DatePart(DateInterval.Day, Now) - 1 Then
+            For i As Integer = 0 To combo_Times.Items.Count - 1
+                If CDate(combo_Times.Items(i)) > CDate(Format(Now, "hh:mm tt")) Then
                     combo_Times.SelectedIndex = i
                     Exit For
                 End If
@@ -1531,7 +1534,7 @@ Public Class FrmSendSMS
             Dim FrmlngnObj As New FrmLogin                     ' Open Login Form
             FrmlngnObj.ShowDialog()
         End If
-        If combo_display_MsgNames.Items.Count() < 0 Then
+        If combo_display_MsgNames.Items.Count() < 1 Then
             GetUserTemplates()
         End If
 
@@ -1555,7 +1558,7 @@ Public Class FrmSendSMS
             Dim strResponse As String
             PostStr = "MsgName=" & HttpUtility.UrlEncode(combo_display_MsgNames.Text)
             PostStr = PostStr & "&delete=Y"
-            PostStr = PostStr & "&user=" & Trim(gstrSMSUserName)
+            PostStr = PostStr & "&user=" & HttpUtility.UrlEncode(Trim(gstrSMSUserName))
             PostStr = PostStr & "&passwd=" & HttpUtility.UrlEncode(Trim(gstrSMSPasswd))
             PostStr = PostStr & "&ver=1.0"
             ' Use the PostInfo method of the ClsPostInfo object
@@ -1587,7 +1590,7 @@ Public Class FrmSendSMS
                 combo_display_MsgNames.Items.RemoveAt(intIndex)
             End If
 
-            MsgBox(strResponse, MsgBoxStyle.Information, "SelvaLia.com")
+            MsgBox(strMsg1, MsgBoxStyle.Information, "SelvaLia.com")
         End If
     End Sub
 
@@ -1613,7 +1616,7 @@ Public Class FrmSendSMS
             Dim strResponse As String
             PostStr = "SaveMsg=" & HttpUtility.UrlEncode(strMsg)
             PostStr = PostStr & "&MsgName=" & HttpUtility.UrlEncode(txt_MsgName.Text)
-            PostStr = PostStr & "&user=" & Trim(gstrSMSUserName)
+            PostStr = PostStr & "&user=" & HttpUtility.UrlEncode(Trim(gstrSMSUserName))
             PostStr = PostStr & "&passwd=" & HttpUtility.UrlEncode(Trim(gstrSMSPasswd))
             PostStr = PostStr & "&ver=1.0"
             ' Use the PostInfo method of the ClsPostInfo object
@@ -1638,12 +1641,15 @@ Public Class FrmSendSMS
                     strMsg1 = strResponse
             End Select
 
-            MsgBox(strResponse, MsgBoxStyle.Information, "SelvaLia.com")
+            MsgBox(strMsg1, MsgBoxStyle.Information, "SelvaLia.com")
             txt_MsgName.Visible = False
 
-            ReDim Preserve msg_Text_Template(combo_display_MsgNames.Items.Count)
-            msg_Text_Template(combo_display_MsgNames.Items.Count) = strMsg
-            combo_display_MsgNames.Items.Add(txt_MsgName.Text)
+            ' A code mapped above, or no connection, means the template was not saved.
+            If strMsg1 = strResponse And InStr(strResponse, "Unable to connect") = 0 Then
+                ReDim Preserve msg_Text_Template(combo_display_MsgNames.Items.Count)
+                msg_Text_Template(combo_display_MsgNames.Items.Count) = strMsg
+                combo_display_MsgNames.Items.Add(txt_MsgName.Text)
+            End If
         End If
 
     End Sub
@@ -1662,7 +1668,7 @@ Public Class FrmSendSMS
     End Sub
 
     Private Sub chk_preview_send_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_preview_send.CheckedChanged
-        If txtEndRow.Text <> "" And txtStartRow.Text <> "" Then
+        If IsNumeric(txtEndRow.Text) And IsNumeric(txtStartRow.Text) Then
             If (CDbl(txtEndRow.Text) - CDbl(txtStartRow.Text) > 30000) And chk_preview_send.Checked Then
                 MsgBox("Preview Is Not Allowed For More Then 30,000 Rows", MsgBoxStyle.Information, "www.selvalia.com")
                 chk_preview_send.Checked = False

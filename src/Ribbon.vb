@@ -102,7 +102,7 @@ Module GlobalSubs
                 Case 32
                     Mid$(URLEncode1, Por, 1) = "+"
                 Case Else
-                    URLEncode1 = Left$(URLEncode1, Por - 1) & "%" & Hex(C) & Mid$(URLEncode1, Por + 1)
+                    URLEncode1 = Left$(URLEncode1, Por - 1) & "%" & Hex(C).PadLeft(2, "0"c) & Mid$(URLEncode1, Por + 1)
             End Select
         Next Por
     End Function

@@ -19,6 +19,7 @@ Public Class Ribbon1
         Dim frmL As New FrmLogin
         Try
             frmL.ShowDialog()
+            frmL.Dispose()
 
             ' Checked after the modal login dialog has closed.
             If IsUserLoggedIn Then
@@ -50,6 +51,7 @@ Public Class Ribbon1
         If Not IsUserLoggedIn Then
             Dim frmL As New FrmLogin
             frmL.ShowDialog()
+            If Not IsUserLoggedIn Then Exit Sub
         End If
 
         Try
@@ -95,13 +97,14 @@ Public Class Ribbon1
 
         Try
             If Not IsUserLoggedIn Then frmL.ShowDialog()
+            frmL.Dispose()
 
-            ' This path enables the menu buttons, while a plain login enables the toolbar buttons.
+            ' A login here enables the toolbar buttons, as a plain login does.
             If IsUserLoggedIn Then
-                btnMbSendSms.Enabled = True
-                btnMbDr.Enabled = True
-                btnMbModeSubmit.Enabled = True
-                btnMbGetBalance.Enabled = True
+                btnTbSendSms.Enabled = True
+                btnTbDr.Enabled = True
+                btnTbModeSubmit.Enabled = True
+                btnTbGetBalance.Enabled = True
 
                 btnMbLogin.Enabled = False
                 btnMbLogout.Enabled = True
@@ -112,19 +115,17 @@ Public Class Ribbon1
 
             Dim strP As String
 
-            strP = "user=" & Trim(gstrSMSUserName)
+            ' Both are URL-encoded, so an "&" or "=" in them can't split the form fields.
+            strP = "user=" & System.Web.HttpUtility.UrlEncode(Trim(gstrSMSUserName))
 
-            ' Only the password is URL-encoded; the user name goes into the form body trimmed but
-            ' unencoded.
             strP = strP & "&passwd=" & System.Web.HttpUtility.UrlEncode(Trim(gstrSMSPasswd))
 
             Dim resp As String
 
             resp = oGPI.PostInfo("SMS_Excel_1/Get_Balance.asp", strP)
 
-            ' Rejected only when the reply neither starts with <SELVALIA> nor ends with </SELVALIA>;
-            ' a reply carrying just one of the two markers passes on.
-            If Not (Mid(resp, 1, Len("<SELVALIA>")) = "<SELVALIA>") And Not (Right(resp, Len("</SELVALIA>")) = "</SELVALIA>") Then
+            ' Rejected unless the reply both starts with <SELVALIA> and ends with </SELVALIA>.
+            If Not (Mid(resp, 1, Len("<SELVALIA>")) = "<SELVALIA>") Or Not (Right(resp, Len("</SELVALIA>")) = "</SELVALIA>") Then
                 MsgBox("Error occured while retrieving SMS balance credits", MsgBoxStyle.Critical, "SelvaLia.com")
                 Exit Sub
             End If
@@ -151,7 +152,7 @@ Public Class Ribbon1
 
             resp = oGPI.PostInfo("SMS_Excel_1/Get_Modes.asp", "")
 
-            If Not (Mid(resp, 1, Len("<SELVALIA>")) = "<SELVALIA>") And Not (Right(resp, Len("</SELVALIA>")) = "</SELVALIA>") Then
+            If Not (Mid(resp, 1, Len("<SELVALIA>")) = "<SELVALIA>") Or Not (Right(resp, Len("</SELVALIA>")) = "</SELVALIA>") Then
                 MsgBox("Error occured while retrieving mode of submissions", MsgBoxStyle.Critical, "SelvaLia.com")
                 Exit Sub
             End If

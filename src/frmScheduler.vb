@@ -50,13 +50,13 @@ Public Class frmScheduler
         Dim dtCurrentTime As Date = Now
         Dim dtmTime As DateTime = Convert.ToDateTime("1/1/2000")
         Dim strTime As String
-        ' This adds 288 slots from 12:00 AM to 11:55 PM in 5-minute steps. The loop stops only
-        ' when the formatted text equals "11:55 PM".
+        ' This adds 288 slots from 12:00 AM to 11:55 PM in 5-minute steps. The loop stops when the
+        ' formatted text equals "11:55 PM" or, where other AM/PM designators apply, the day ends.
         Do
             strTime = dtmTime.ToString("hh:mm tt")
             dtmTime = dtmTime.AddMinutes(5)
             combo_Times.Items.Add(strTime)
-            If strTime = "11:55 PM" Then
+            If strTime = "11:55 PM" Or dtmTime.Day <> 1 Then
                 Exit Do
             End If
         Loop
@@ -148,6 +148,10 @@ Public Class frmScheduler
     ''' </summary>
     Private Sub btn_save_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_save.Click
         Dim postObj As ClsPostInfo = New ClsPostInfo(GlobalSubs.gstrServer, CStr(GlobalSubs.gintPort))
+        If listScheduledData.SelectedItems.Count <= 0 Then
+            MsgBox("Please Select Scheduler To Edit!!!", MsgBoxStyle.Information, "SelvaLia.com")
+            Exit Sub
+        End If
         If DateAndTime.Year(Now()) < 2012 Then
 
             MsgBox("Please Correct Your System Clock And Submit Again.", MsgBoxStyle.Information, "www.selvalia.com")
@@ -196,17 +200,13 @@ Public Class frmScheduler
         items = listScheduledData.SelectedItems
 
         ' With several rows selected, the last one wins; its IDs go as the row holds them, comma-joined.
-        ' With none selected, previousId stays empty.
-        ' The row text changes here, before the gateway replies.
         For Each item In items
             previousId = item.SubItems(3).Text
-            item.SubItems(2).Text = CDate(combo_month.Text + "/" + combo_dd.Text + "/" + combo_year.Text + " " + combo_Times.Text).ToString("dddd dd MMM yyyy hh:mm tt")
         Next
 
         postString = "schIDs=" & previousId
         postString = postString & "&newDateTimeMin=" & newDateTimeMin
-        postString = postString & "&user=" & Trim(GlobalSubs.gstrSMSUserName)
-        ' Only the password is URL-encoded.
+        postString = postString & "&user=" & HttpUtility.UrlEncode(Trim(GlobalSubs.gstrSMSUserName))
         postString = postString & "&passwd=" & HttpUtility.UrlEncode(Trim(GlobalSubs.gstrSMSPasswd))
 
         postString = postString & "&ver=1.0"
@@ -243,8 +243,14 @@ Public Class frmScheduler
 
 
         End Select
-        ' Shows the gateway's raw reply.
-        MsgBox(postResult, MsgBoxStyle.Information, "SelvaLia.com")
+        ' A code mapped above is a rejection: the rows keep their time.
+        If SendSMSResultString Is Nothing Or SendSMSResultString = postResult Then
+            For Each item In items
+                item.SubItems(2).Text = CDate(combo_month.Text + "/" + combo_dd.Text + "/" + combo_year.Text + " " + combo_Times.Text).ToString("dddd dd MMM yyyy hh:mm tt")
+            Next
+        End If
+        ' Shows the mapped text, or the gateway's reply as it came.
+        MsgBox(If(SendSMSResultString, postResult), MsgBoxStyle.Information, "SelvaLia.com")
 
 
     End Sub
@@ -259,7 +265,7 @@ Public Class frmScheduler
         Dim postResult As String
         Dim SendSMSResultString As String
         postString = "getScheduledSMS=Y"
-        postString = postString & "&user=" & Trim(GlobalSubs.gstrSMSUserName)
+        postString = postString & "&user=" & HttpUtility.UrlEncode(Trim(GlobalSubs.gstrSMSUserName))
         postString = postString & "&passwd=" & HttpUtility.UrlEncode(Trim(GlobalSubs.gstrSMSPasswd))
 
         postString = postString & "&ver=1.0"
@@ -382,8 +388,9 @@ Public Class frmScheduler
             prevschedulerTitle = item.SubItems(0).Text
             _PrevDate = CDate(item.SubItems(2).Text)
             prevNoOfSMS = CInt(item.SubItems(1).Text)
-            combo_dd.SelectedIndex = DatePart(DateInterval.Day, _PrevDate) - 1
+            combo_year.SelectedItem = Year(_PrevDate)
             combo_month.SelectedIndex = Month(_PrevDate) - 1
+            combo_dd.SelectedIndex = DatePart(DateInterval.Day, _PrevDate) - 1
             For count As Integer = 0 To combo_Times.Items.Count - 1
                 If (CDate(combo_Times.Items(count)) >= TimeValue(_PrevDate)) Then
                     combo_Times.SelectedIndex = count
@@ -430,7 +437,7 @@ Public Class frmScheduler
         Dim postResult1 As String
         Dim SendSMSResultString1 As String
         postString1 = "schIDs=" & schedulerID
-        postString1 = postString1 & "&user=" & Trim(GlobalSubs.gstrSMSUserName)
+        postString1 = postString1 & "&user=" & HttpUtility.UrlEncode(Trim(GlobalSubs.gstrSMSUserName))
         postString1 = postString1 & "&passwd=" & HttpUtility.UrlEncode(Trim(GlobalSubs.gstrSMSPasswd))
 
         postString1 = postString1 & "&ver=1.0"
@@ -468,18 +475,11 @@ Public Class frmScheduler
         End Select
 
 
-        MsgBox(postResult1, MsgBoxStyle.Information, "SelvaLia.com")
-        ' The row is removed only when the reply contains "Success". The loop exits after the
-        ' first removal because removing an item changes the selection collection.
+        MsgBox(If(SendSMSResultString1, postResult1), MsgBoxStyle.Information, "SelvaLia.com")
+        ' The row is removed only when the reply contains "Success": the last selected one, whose
+        ' IDs were sent.
         If (InStr(1, postResult1, "Success") <> 0) Then
-            For Each item In items
-
-
-                item.Remove()
-                Exit Sub
-
-            Next
-
+            items(items.Count - 1).Remove()
         End If
     End Sub
 

@@ -154,6 +154,13 @@ Public Class SendTests
         Assert.Equal({"Message is considering language SMS Send Anyway", "2 SMS Messages Sent"}, shown)
         Assert.Equal({"919876500001:नमस्ते Anna, स्वागत", "919876500003:नमस्ते Cara, स्वागत"}, Received())
         Assert.Equal({"Save_UnicodeExcelData_v1.asp", "Unicode"}, {LastPost().Key, Gateway.Messages.Last().Type})
+
+        ' A failure on the way is shown, not dropped: here "Use a proxy server" with no server named.
+        Button("Proxy Settings").PerformClick()
+        Dim proxy As Form = Application.OpenForms.Cast(Of Form).Single(Function(x) x.Name = "FrmProxySettings")
+        Control(proxy, "txtProxyName").Text = ""
+        Click(proxy, "cmdSave")
+        Assert.Contains("UriFormatException", Drive(Sub() Click(f, "cmdSend"), Msg("OK"), Msg()).Last())
     End Sub
 
     <Fact>
@@ -163,6 +170,13 @@ Public Class SendTests
         Control(f, "txtMsg1").Text = "Later #A#"
         Dim due As Date = Today.AddDays(2).AddHours(10)
         Dim scheduled As Integer = Gateway.Schedule.Count
+        ' Picking today's day moves the time to the first slot after now.
+        Check(f, "chkSetScheduler")
+        Dim times As ComboBox = CType(Control(f, "combo_Times"), ComboBox)
+        times.SelectedIndex = 0
+        CType(Control(f, "combo_dd"), ComboBox).SelectedIndex = -1
+        CType(Control(f, "combo_dd"), ComboBox).SelectedIndex = Today.Day - 1
+        Assert.Equal(Enumerable.Range(0, 288).FirstOrDefault(Function(i) 5 * i > Math.Floor(Now.TimeOfDay.TotalMinutes)), times.SelectedIndex)
         Dim shown = Schedule(f, "Reminder", due)
         Assert.Equal("2 SMS(s) Scheduled Successfully. Credits will be deducted at the time of sending SMS!!!", shown.Last())
         Assert.Empty(Received())
@@ -177,13 +191,33 @@ Public Class SendTests
         Dim f As Form = OpenSendSms()
         SetRows(f, "2", "4")
         Control(f, "txtMsg1").Text = "Batch"
-        Schedule(f, "Batch two", Today.AddDays(2).AddHours(9))
+        Schedule(f, "Batch two", Today.AddYears(1).AddDays(2).AddHours(9))
         Dim ids() As Integer = Gateway.Schedule.Where(Function(s) s.Title = "Batch two").Select(Function(s) s.Id).ToArray()
+
+        ' Under other AM/PM designators the form still opens, with the day's 288 time slots.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Empty(Drive(AddressOf Button("Scheduler").PerformClick))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Dim german As Form = Application.OpenForms.Cast(Of Form).Single(Function(x) x.Name = "frmScheduler")
+        Assert.Equal(288, CType(Control(german, "combo_Times"), ComboBox).Items.Count)
+        german.Dispose()
+
         Button("Scheduler").PerformClick()
         Dim scheduler As Form = Application.OpenForms.Cast(Of Form).Single(Function(x) x.Name = "frmScheduler")
         Dim row As ListViewItem = CType(Control(scheduler, "listScheduledData"), ListView).Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "Batch two")
         Assert.Equal({"2", String.Join(",", ids)}, {row.SubItems(1).Text, row.SubItems(3).Text})
+        Dim posts As Integer = Gateway.Requests.Count
+        Assert.Equal({"Please Select Scheduler To Edit!!!"}, Drive(Sub() Click(scheduler, "btn_save"), Msg()))
+        Assert.Equal(posts, Gateway.Requests.Count)
         row.Selected = True
+        ' Its date is copied into the year, month and day lists.
+        Dim rowDate As Date = CDate(row.SubItems(2).Text)
+        Assert.Equal({rowDate.Year, rowDate.Month, rowDate.Day},
+                     {CInt(Control(scheduler, "combo_year").Text), CType(Control(scheduler, "combo_month"), ComboBox).SelectedIndex + 1, CInt(Control(scheduler, "combo_dd").Text)})
         Dim moved As Date = Today.AddDays(3).AddHours(11)
         SetDate(scheduler, moved)
         Assert.Equal("Scheduler updated for 2 SMS(s)", Drive(Sub() Click(scheduler, "btn_save"), Msg("Yes"), Msg()).Last())
