@@ -29,7 +29,7 @@ Public Class FrmDR
         Try
             If Not IsUserLoggedIn Then Exit Sub
 
-            Dim strP As String = "user=" & Trim(gstrSMSUserName)
+            Dim strP As String = "user=" & HttpUtility.UrlEncode(Trim(gstrSMSUserName))
             strP = strP & "&passwd=" & HttpUtility.UrlEncode(Trim(gstrSMSPasswd))
             Me.Cursor = Cursors.WaitCursor
             Dim resp As String = objClsPostInfo.PostInfo("SMS_Excel_1/Get_DeliveryReport.asp", strP)
