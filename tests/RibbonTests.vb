@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>Login, logout, credits, modes, proxy settings, demo and the ribbon XML (jobs 2 to 6, 15, 16).</summary>
+''' <summary>Login, logout, credits, modes, proxy settings, demo and the ribbon XML.</summary>
 Public Class RibbonTests
     Inherits ExcelTest
 

@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>Send SMS from the sheet, its options, templates, merge columns and mistakes (jobs 7 to 12, 17), and the delivery report (job 13).</summary>
+''' <summary>Send SMS from the sheet, its options, templates, merge columns and mistakes, and the delivery report.</summary>
 Public Class SendTests
     Inherits ExcelTest
 
