@@ -4,7 +4,7 @@ Public Class FrmLogin
 
     Private Sub cmdLogin_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdLogin.Click
 
-        Dim stdErr As ClsPostInfo = New ClsPostInfo(gstrServer, CStr(gintPort))
+        Dim objClsPostInfo As ClsPostInfo = New ClsPostInfo(gstrServer, CStr(gintPort))
 
         Dim strReturnValue As String, strArg As String, strMsg As String
 
@@ -31,7 +31,7 @@ Public Class FrmLogin
             strArg = strArg & "&passwd=" & HttpUtility.UrlEncode(Trim(txtPasswd.Text))
 
             Me.Cursor = Cursors.WaitCursor
-            strReturnValue = stdErr.PostInfo("SMS_Excel_1/LoginCheck.asp", strArg)
+            strReturnValue = objClsPostInfo.PostInfo("SMS_Excel_1/LoginCheck.asp", strArg)
 
             ' These are cleared only once a reply arrives, so any reply other than "000" logs the
             ' user out; if PostInfo throws, the earlier login is kept.
@@ -84,12 +84,12 @@ Public Class FrmLogin
         End Try
     End Sub
 
-    Private Sub cmdCancel_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
+    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         Me.Dispose()
     End Sub
 
     Private Sub txtPasswd_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtPasswd.KeyPress
-        If e.KeyChar = ChrW(13) Then
+        If e.KeyChar = ChrW(Keys.Enter) Then
             SendKeys.Send("{TAB}")
             e.Handled = True
 
