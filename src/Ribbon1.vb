@@ -201,7 +201,7 @@ Public Class Ribbon1
     End Sub
 
 
-    Private Sub frmschduler_Click(sender As Object, e As RibbonControlEventArgs) Handles frmschduler.Click
+    Private Sub btnMbScheduler_Click(sender As Object, e As RibbonControlEventArgs) Handles btnMbScheduler.Click
         Dim frmSched As New frmScheduler
 
         Try
