@@ -6,14 +6,14 @@ Imports System.Web
 ''' </summary>
 Public Class frmScheduler
 
-    Private Sub frmSchduler_load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmScheduler_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
 
         ' The login dialog is modal, so the fetch below runs only after it closes, using whatever
         ' credentials are then held in GlobalSubs.
         If GlobalSubs.IsUserLoggedIn = False Then
-            Dim frmLoggin As New FrmLogin
-            frmLoggin.ShowDialog()
+            Dim frmL As New FrmLogin
+            frmL.ShowDialog()
         End If
 
         editdatetime.Visible = True
@@ -166,10 +166,10 @@ Public Class frmScheduler
         Dim strNewDate As String
 
         Dim selDate As String = combo_month.Text + "/" + combo_dd.Text + "/" + combo_year.Text + " " + combo_Times.Text
-        Dim flag As Boolean = IsDate(CDate(selDate))
-        Dim c As Boolean = CDate(combo_month.Text + "/" + combo_dd.Text + "/" + combo_year.Text + " " + combo_Times.Text) > Now()
+        Dim blnIsDate As Boolean = IsDate(CDate(selDate))
+        Dim blnIsLater As Boolean = CDate(combo_month.Text + "/" + combo_dd.Text + "/" + combo_year.Text + " " + combo_Times.Text) > Now()
 
-        If (flag = True And c) Then
+        If (blnIsDate = True And blnIsLater) Then
 
         Else
             MsgBox("Please Select Date & Time Greater Than '" & Now, MsgBoxStyle.Information, "www.selvalia.com")
@@ -190,7 +190,7 @@ Public Class frmScheduler
         ' are today's seconds.
         dt = DateAdd("n", CInt(newDateTimeMin), Now)
         strNewDate = dt.ToString("dddd dd MMM yyyy hh:mm tt")
-        If (MsgBox("Are You Sure You Want To Set Scheculer On " + Chr(10) + "'" + strNewDate + "'", MsgBoxStyle.YesNo Or MsgBoxStyle.Information, "www.selvalia.com") = MsgBoxResult.No) Then
+        If (MsgBox("Are You Sure You Want To Set Scheculer On " + vbLf + "'" + strNewDate + "'", MsgBoxStyle.YesNo Or MsgBoxStyle.Information, "www.selvalia.com") = MsgBoxResult.No) Then
             Exit Sub
         End If
         Dim previousId As String
@@ -306,13 +306,13 @@ Public Class frmScheduler
             postResult = Mid(postResult, 1, Len(postResult) - 1)
             Dim strStringArr() As String = Split(postResult, ",")
             Dim thisArr() As String
-            Dim intNewCount As Object
+            Dim intNewCount As Integer
             Dim strScheduledDateTime As String = Nothing
-            Dim strtoSchedulerNo As String = Nothing
+            Dim strSchedulerTitle As String = Nothing
             Dim NoOfSMS As Integer = Nothing
             Dim SchedulerIDs As String = Nothing
-            Dim delim As Object
-            Dim strNum As String
+            Dim delim As String
+            Dim strDateTime As String
             NoOfSMS = 1
             intNewCount = 1
             For i As Integer = 0 To UBound(strStringArr)
@@ -321,10 +321,10 @@ Public Class frmScheduler
                 ' Records are grouped by title plus this formatted minute text. For example,
                 ' "5-A-x-60,6-A-x-60," becomes one row: A, 2, an hour from now, "5,6".
                 dt = DateAdd("n", CInt(thisArr(3)), Now)
-                strNum = dt.ToString("dddd dd MMM yyyy hh:mm tt")
+                strDateTime = dt.ToString("dddd dd MMM yyyy hh:mm tt")
 
                 ' Only adjacent records merge, so the gateway's order decides the grouping.
-                If strScheduledDateTime = strNum And strtoSchedulerNo = thisArr(1) Then
+                If strScheduledDateTime = strDateTime And strSchedulerTitle = thisArr(1) Then
                     NoOfSMS = NoOfSMS + 1
                     SchedulerIDs = SchedulerIDs & delim & thisArr(0)
                     delim = ","
@@ -332,7 +332,7 @@ Public Class frmScheduler
                     ' At i = 0 there is no earlier group to write out.
                     If i > 0 Then
                         Dim newItem As ListViewItem
-                        newItem = listScheduledData.Items.Add(strtoSchedulerNo)
+                        newItem = listScheduledData.Items.Add(strSchedulerTitle)
                         With newItem
                             .SubItems.Add(CStr(NoOfSMS))
                             .SubItems.Add(strScheduledDateTime)
@@ -349,16 +349,16 @@ Public Class frmScheduler
                     Dim dt1 As DateTime
                     dt1 = DateAdd("n", CInt(thisArr(3)), Now)
                     strScheduledDateTime = dt1.ToString("dddd dd MMM yyyy hh:mm tt")
-                    strtoSchedulerNo = thisArr(1)
+                    strSchedulerTitle = thisArr(1)
                     SchedulerIDs = SchedulerIDs & delim & thisArr(0)
                     delim = ","
                 End If
 
             Next
             ' Writes out the last group, which the loop never reaches.
-            Dim newitem1 As ListViewItem
-            newitem1 = listScheduledData.Items.Add(strtoSchedulerNo)
-            With newitem1
+            Dim lastItem As ListViewItem
+            lastItem = listScheduledData.Items.Add(strSchedulerTitle)
+            With lastItem
                 .SubItems.Add(CStr(NoOfSMS))
                 .SubItems.Add(strScheduledDateTime)
                 .SubItems.Add(SchedulerIDs)
@@ -429,56 +429,56 @@ Public Class frmScheduler
         Next
 
 
-        If MsgBox("Do You Really Want To Delete Scheduler? " + Chr(10) + """" + schedulerTitle + """", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "SelvaLia.com") = MsgBoxResult.No Then
+        If MsgBox("Do You Really Want To Delete Scheduler? " + vbLf + """" + schedulerTitle + """", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "SelvaLia.com") = MsgBoxResult.No Then
             Exit Sub
         End If
 
-        Dim postString1 As String
-        Dim postResult1 As String
-        Dim SendSMSResultString1 As String
-        postString1 = "schIDs=" & schedulerID
-        postString1 = postString1 & "&user=" & HttpUtility.UrlEncode(Trim(GlobalSubs.gstrSMSUserName))
-        postString1 = postString1 & "&passwd=" & HttpUtility.UrlEncode(Trim(GlobalSubs.gstrSMSPasswd))
+        Dim postString As String
+        Dim postResult As String
+        Dim SendSMSResultString As String
+        postString = "schIDs=" & schedulerID
+        postString = postString & "&user=" & HttpUtility.UrlEncode(Trim(GlobalSubs.gstrSMSUserName))
+        postString = postString & "&passwd=" & HttpUtility.UrlEncode(Trim(GlobalSubs.gstrSMSPasswd))
 
-        postString1 = postString1 & "&ver=1.0"
-        postResult1 = postObj.PostInfo("SMS_Excel_1/EditDeleteScheduler.asp", postString1)
+        postString = postString & "&ver=1.0"
+        postResult = postObj.PostInfo("SMS_Excel_1/EditDeleteScheduler.asp", postString)
 
-        Select Case postResult1
+        Select Case postResult
             Case "000"
                 'NEW SMS_GOOD_NEW_MESSAGES
 
             Case "001"
                 'SMS_NO_BALANCE
-                SendSMSResultString1 = "No Balance. Please buy SMS credits from SelvaLia.com"
+                SendSMSResultString = "No Balance. Please buy SMS credits from SelvaLia.com"
 
             Case "002"
                 'SMS_INVALID_USER
-                SendSMSResultString1 = "Invalid User Name"
+                SendSMSResultString = "Invalid User Name"
 
             Case "003"
                 'SMS_INVALID_PASSWORD
-                SendSMSResultString1 = "Invalid Password"
+                SendSMSResultString = "Invalid Password"
 
 
             Case "0110"
                 'SMS_BLOCK_ACCOUNT
-                SendSMSResultString1 = "Your account has been blocked"
+                SendSMSResultString = "Your account has been blocked"
 
             Case "<ERROR>"
                 'SMS_ERROR
-                SendSMSResultString1 = "Error occured while sending SMS messages"
+                SendSMSResultString = "Error occured while sending SMS messages"
 
             Case Else
-                SendSMSResultString1 = postResult1
+                SendSMSResultString = postResult
 
 
         End Select
 
 
-        MsgBox(If(SendSMSResultString1, postResult1), MsgBoxStyle.Information, "SelvaLia.com")
+        MsgBox(If(SendSMSResultString, postResult), MsgBoxStyle.Information, "SelvaLia.com")
         ' The row is removed only when the reply contains "Success": the last selected one, whose
         ' IDs were sent.
-        If (InStr(1, postResult1, "Success") <> 0) Then
+        If (InStr(1, postResult, "Success") <> 0) Then
             items(items.Count - 1).Remove()
         End If
     End Sub
