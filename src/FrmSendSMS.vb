@@ -13,7 +13,7 @@ Public Class FrmSendSMS
 
     Public Function SendSMS() As Boolean
         Dim i As Integer
-        Dim intIsLongSMS As Boolean
+        Dim blnIsLongSMS As Boolean
         Dim longStartRow As Long
         Dim longEndRow As Long
         Dim strResponse As String
@@ -26,12 +26,12 @@ Public Class FrmSendSMS
         Dim objfrmDisplay As New FrmDisplay
         Dim strTOS As String = "N"
         Dim strSenderid As String = Nothing
-        Dim IntLanguage As Integer = 0
+        Dim intNewRecord As Integer = 0
         Dim blnLang As Boolean = True
         Dim Msg_Text As String
         Dim displymsg As String
         Dim Mobil_String As New System.Text.StringBuilder("")
-        Dim mobileDataArray() As String = Nothing
+        Dim aryCells() As String = Nothing
         Dim MsgData As String = ""
         Dim MobilNumbrStrng_Time As New System.Text.StringBuilder("")
         Dim MobileString As String
@@ -47,12 +47,12 @@ Public Class FrmSendSMS
             If IsUserLoggedIn Then
 
                 ' Initialize Variables
-                intIsLongSMS = False
+                blnIsLongSMS = False
                 longStartRow = 0
                 longEndRow = 0
 
                 ' Check whether flash check box is checked.
-                If FlashCheckBox.Checked = "True" Then
+                If FlashCheckBox.Checked = True Then
                     strTOS = "FLASH"
                 End If
 
@@ -105,15 +105,15 @@ Public Class FrmSendSMS
                 intCntr1 = 1
                 Me.Cursor = Cursors.WaitCursor
 
-                ' Get sell Names from the Message for searching the value
+                ' Get cell names from the message for searching the value
                 Do
                     dblCntr = InStr(dblCntr, Msg_Text, "#")
                     If dblCntr = 0 Then Exit Do
                     intCntr = InStr(dblCntr + 1, Msg_Text, "#")
                     If intCntr = 0 Then Exit Do
 
-                    ReDim Preserve mobileDataArray(n)
-                    mobileDataArray(n) = Mid(Msg_Text, dblCntr + 1, intCntr - dblCntr - 1)
+                    ReDim Preserve aryCells(n)
+                    aryCells(n) = Mid(Msg_Text, dblCntr + 1, intCntr - dblCntr - 1)
                     dblCntr = intCntr + 1
                     n += 1
 
@@ -143,12 +143,12 @@ Public Class FrmSendSMS
 
                         If n > 0 Then
 
-                            For n = 0 To UBound(mobileDataArray)
+                            For n = 0 To UBound(aryCells)
                                 If longStartRow > longEndRow Then
                                     Exit Do
                                 End If
-                                CellName = "#" & mobileDataArray(n) & "#"
-                                Str_Msg = Replace(Str_Msg, CellName, oApp.ActiveSheet.Range(mobileDataArray(n) & longStartRow).Value)
+                                CellName = "#" & aryCells(n) & "#"
+                                Str_Msg = Replace(Str_Msg, CellName, oApp.ActiveSheet.Range(aryCells(n) & longStartRow).Value)
                                 If IsUnicode_Cnt(Str_Msg) > 5 And blnLang Then
 
                                     If MessageBox.Show("Message is considering language SMS Send Anyway", "Language Sms", MessageBoxButtons.OKCancel, MessageBoxIcon.None, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.OK Then
@@ -165,20 +165,20 @@ Public Class FrmSendSMS
                                     End If
                                 End If
                                 If displymsg = "" Then
-                                    displymsg = mobileDataArray(n) & Chr(1) & Replace(Replace(oApp.ActiveSheet.Range(mobileDataArray(n) & longStartRow).Value, Chr(1), ""), Chr(127), "")
+                                    displymsg = aryCells(n) & Chr(1) & Replace(Replace(oApp.ActiveSheet.Range(aryCells(n) & longStartRow).Value, Chr(1), ""), Chr(127), "")
 
-                                    Mobil_String.Append(mobileDataArray(n) & Chr(1) & Replace(Replace(oApp.ActiveSheet.Range(mobileDataArray(n) & longStartRow).Value, Chr(1), ""), Chr(127), ""))
-                                ElseIf IntLanguage = 1 Then
-                                    Mobil_String.Append(mobileDataArray(n) & Chr(1) & Replace(Replace(Replace(oApp.ActiveSheet.Range(mobileDataArray(n) & longStartRow).Value, Chr(1), ""), Chr(127), ""), Chr(2), ""))
-                                    IntLanguage = 0
+                                    Mobil_String.Append(aryCells(n) & Chr(1) & Replace(Replace(oApp.ActiveSheet.Range(aryCells(n) & longStartRow).Value, Chr(1), ""), Chr(127), ""))
+                                ElseIf intNewRecord = 1 Then
+                                    Mobil_String.Append(aryCells(n) & Chr(1) & Replace(Replace(Replace(oApp.ActiveSheet.Range(aryCells(n) & longStartRow).Value, Chr(1), ""), Chr(127), ""), Chr(2), ""))
+                                    intNewRecord = 0
                                 Else
-                                    Mobil_String.Append(Chr(2) & mobileDataArray(n) & Chr(1) & Replace(Replace(Replace(oApp.ActiveSheet.Range(mobileDataArray(n) & longStartRow).Value, Chr(1), ""), Chr(127), ""), Chr(2), ""))
+                                    Mobil_String.Append(Chr(2) & aryCells(n) & Chr(1) & Replace(Replace(Replace(oApp.ActiveSheet.Range(aryCells(n) & longStartRow).Value, Chr(1), ""), Chr(127), ""), Chr(2), ""))
                                 End If
                             Next
 
                             If displymsg <> "" Then
                                 Mobil_String.Append(Chr(127))
-                                IntLanguage = 1
+                                intNewRecord = 1
                             End If
                         End If
                         n1 += 1
@@ -217,10 +217,10 @@ Public Class FrmSendSMS
 
 
                         ' Check if the SMS is a Long SMS or ordinary...
-                        If i > 160 And intIsLongSMS = False Then
+                        If i > 160 And blnIsLongSMS = False Then
                             Me.Cursor = Cursors.Default
                             If MsgBox("SMS message contains more than 160 characters for the row(" & longStartRow & ")." & vbCrLf & "Would you like to send more than 160 characters.", MsgBoxStyle.OkCancel, "SelvaLia.com") = MsgBoxResult.Ok Then
-                                intIsLongSMS = True
+                                blnIsLongSMS = True
                                 Me.Cursor = Cursors.WaitCursor
                             Else
                                 Exit Function
@@ -272,9 +272,8 @@ Public Class FrmSendSMS
                     End If
                     Application.DoEvents()
                 Loop
-                mobileDataArray = Nothing
+                aryCells = Nothing
 
-                Dim FrmlngnObj1 As New FrmDisplay
                 If chk_preview_send.Checked = True Then
                     If n1 > 0 Then
                         ContinueFromPreview = False
@@ -287,13 +286,11 @@ Public Class FrmSendSMS
                             msgarray = Nothing
                             mnoArray = Nothing
                             frmPrevw.Dispose()
-                            FrmlngnObj1.Dispose()
                             Exit Function
                         End If
                     Else
                         MsgBox("There Is No Mobile Number In Specified Range.", MsgBoxStyle.Information, "www.selvalia.com")
                         ValRanges = Nothing
-                        FrmlngnObj1.Dispose()
                         Exit Function
                     End If
                 End If
@@ -323,7 +320,7 @@ Public Class FrmSendSMS
                     If String.IsNullOrEmpty(strSenderid) Then
                         strSenderid = "SOLNEVAN"
                     End If
-                    Dim postStr As Object = "mobilenumber=" & MobilNumbrStrng_Time.ToString
+                    Dim postStr As String = "mobilenumber=" & MobilNumbrStrng_Time.ToString
                     postStr = postStr & "&message=" & HttpUtility.UrlEncode(Msg_Text)
                     postStr = postStr & "&MMCellData=" & HttpUtility.UrlEncode(MsgData)
                     postStr = postStr & "&user=" & HttpUtility.UrlEncode(Trim(gstrSMSUserName))
@@ -332,7 +329,7 @@ Public Class FrmSendSMS
                     postStr = postStr & "&ver=1.0"
                     postStr = postStr & "&sendername=" & HttpUtility.UrlEncode(Trim(strSenderid))
                     postStr = postStr & "&tos=" & strTOS
-                    If intIsLongSMS = True Then
+                    If blnIsLongSMS = True Then
                         postStr = postStr & "&IsConcatSMS=1"
                     Else
                         postStr = postStr & "&IsConcatSMS=0"
@@ -449,14 +446,14 @@ Public Class FrmSendSMS
         Dim Msg_Txt As String
         Dim Mobil_String As String = ""
         Dim Msg_Array As String = ""
-        Dim mobileDataArray() As String = Nothing
+        Dim aryCells() As String = Nothing
         Dim MsgData As String = ""
         Dim MobilNumbrStrng_Time As String = ""
         Dim lngExcelRows1() As Long = Nothing
         Dim Str_Msg As String
         Dim MobileString As String
         Dim CellName As String
-        If FlashCheckBox.Checked = "True" Then
+        If FlashCheckBox.Checked = True Then
             MsgBox("Language Flash SMS not supported")
             FlashCheckBox.Checked = False
             Exit Function
@@ -514,15 +511,15 @@ Public Class FrmSendSMS
                 intCntr1 = 1
                 Me.Cursor = Cursors.WaitCursor
 
-                ' Get sell Names from the Message for searching the value
+                ' Get cell names from the message for searching the value
                 Do
                     dblCntr = InStr(dblCntr, Msg_Txt, "#")
                     If dblCntr = 0 Then Exit Do
                     intCntr = InStr(dblCntr + 1, Msg_Txt, "#")
                     If intCntr = 0 Then Exit Do
 
-                    ReDim Preserve mobileDataArray(n)
-                    mobileDataArray(n) = Mid(Msg_Txt, dblCntr + 1, intCntr - dblCntr - 1)
+                    ReDim Preserve aryCells(n)
+                    aryCells(n) = Mid(Msg_Txt, dblCntr + 1, intCntr - dblCntr - 1)
                     dblCntr = intCntr + 1
                     n += 1
 
@@ -554,21 +551,21 @@ Public Class FrmSendSMS
 
                             If n > 0 Then
 
-                                For n = 0 To UBound(mobileDataArray)      'for generating differnet messages as column value changes
+                                For n = 0 To UBound(aryCells)      'for generating differnet messages as column value changes
                                     If StartRow > EndRow Then
                                         Exit Do
                                     End If
-                                    CellName = "#" & mobileDataArray(n) & "#"
-                                    Str_Msg = Replace(Str_Msg, CellName, oApp.ActiveSheet.Range(mobileDataArray(n) & StartRow).Value, 1)
+                                    CellName = "#" & aryCells(n) & "#"
+                                    Str_Msg = Replace(Str_Msg, CellName, oApp.ActiveSheet.Range(aryCells(n) & StartRow).Value, 1)
 
                                     Msg_Array = Str_Msg
                                     If MsgData = "" Then
-                                        MsgData = conStringToHex(mobileDataArray(n)) & "G" & conStringToHex(oApp.ActiveSheet.Range(mobileDataArray(n) & StartRow).Value)
+                                        MsgData = conStringToHex(aryCells(n)) & "G" & conStringToHex(oApp.ActiveSheet.Range(aryCells(n) & StartRow).Value)
                                     Else
                                         If Mid(MsgData, MsgData.Length) = "I" Then
-                                            MsgData = MsgData & conStringToHex(mobileDataArray(n)) & "G" & conStringToHex(oApp.ActiveSheet.Range(mobileDataArray(n) & StartRow).Value)
+                                            MsgData = MsgData & conStringToHex(aryCells(n)) & "G" & conStringToHex(oApp.ActiveSheet.Range(aryCells(n) & StartRow).Value)
                                         Else
-                                            MsgData = MsgData & "H" & conStringToHex(mobileDataArray(n)) & "G" & conStringToHex(oApp.ActiveSheet.Range(mobileDataArray(n) & StartRow).Value)
+                                            MsgData = MsgData & "H" & conStringToHex(aryCells(n)) & "G" & conStringToHex(oApp.ActiveSheet.Range(aryCells(n) & StartRow).Value)
                                         End If
                                     End If
                                 Next
@@ -649,8 +646,7 @@ Public Class FrmSendSMS
                     End If
 
                 Loop
-                mobileDataArray = Nothing
-                Dim FrmlngnObj1 As New FrmDisplay
+                aryCells = Nothing
                 If chk_preview_send.Checked = True Then
                     If n1 > 0 Then
                         ContinueFromPreview = False
@@ -663,13 +659,11 @@ Public Class FrmSendSMS
                             msgarray = Nothing
                             mnoArray = Nothing
                             frmPrevw.Dispose()
-                            FrmlngnObj1.Dispose()
                             Exit Function
                         End If
                     Else
                         MsgBox("There Is No Mobile Number In Specified Range.", MsgBoxStyle.Information, "www.selvalia.com")
                         lngExcelRows1 = Nothing
-                        FrmlngnObj1.Dispose()
                         Exit Function
                     End If
                 End If
@@ -696,7 +690,7 @@ Public Class FrmSendSMS
                         strSenderid = "SOLNEVAN"
                     End If
                     ' Create the POST string
-                    Dim postStr As Object = "mobilenumber=" & MobilNumbrStrng_Time
+                    Dim postStr As String = "mobilenumber=" & MobilNumbrStrng_Time
                     postStr = postStr & "&message=" & HttpUtility.UrlEncode(conStringToHex(Msg_Txt))
                     postStr = postStr & "&MMCellData=" & HttpUtility.UrlEncode(MsgData)
                     postStr = postStr & "&user=" & HttpUtility.UrlEncode(Trim(gstrSMSUserName))
@@ -1148,18 +1142,18 @@ Public Class FrmSendSMS
     End Sub
     Private Sub BuildCells()
         Try
-            Dim strChar As Byte
-            Dim strChar1 As Byte
-            For strChar = 64 To 90
-                For strChar1 = 65 To 90
-                    If strChar > 64 Then
-                        cmbMobileNumbersCell.Items.Add(Chr(strChar) & Chr(strChar1))
-                        lstExcelCells.Items.Add(Chr(strChar) & Chr(strChar1))
+            Dim bytChar As Byte
+            Dim bytChar1 As Byte
+            For bytChar = 64 To 90
+                For bytChar1 = 65 To 90
+                    If bytChar > 64 Then
+                        cmbMobileNumbersCell.Items.Add(Chr(bytChar) & Chr(bytChar1))
+                        lstExcelCells.Items.Add(Chr(bytChar) & Chr(bytChar1))
                     Else
-                        cmbMobileNumbersCell.Items.Add(Chr(strChar1))
-                        lstExcelCells.Items.Add(Chr(strChar1))
+                        cmbMobileNumbersCell.Items.Add(Chr(bytChar1))
+                        lstExcelCells.Items.Add(Chr(bytChar1))
                     End If
-                    If (Chr(strChar) & Chr(strChar1) = "IV") Then
+                    If (Chr(bytChar) & Chr(bytChar1) = "IV") Then
                         lstExcelCells.SelectedIndex = 0
                         cmbMobileNumbersCell.SelectedIndex = 0
                         Exit Sub
@@ -1193,26 +1187,26 @@ Public Class FrmSendSMS
             btn_getTemplates.Visible = False
             txt_MsgName.Visible = False
         End If
-        Dim abc As Integer = DatePart(DateInterval.Year, Now)
+        Dim intCurrentYear As Integer = DatePart(DateInterval.Year, Now)
 
-        For i As Integer = abc To DatePart(DateInterval.Year, Now) + 5
+        For i As Integer = intCurrentYear To DatePart(DateInterval.Year, Now) + 5
             combo_year.Items.Add(i)
         Next
 
         combo_year.SelectedIndex = 0
 
-        Dim xyz As New Date
-        Dim ct As Date
-        xyz = Convert.ToDateTime("1/1/2000")
-        Dim abcd As Date
+        Dim dtMonth As Date
+        Dim dtCurrentTime As Date
+        dtMonth = Convert.ToDateTime("1/1/2000")
+        Dim newMonth As Date
         For i As Integer = 0 To 11
-            abcd = xyz.AddMonths(i)
-            combo_month.Items.Add(abcd.ToString("MMMM"))
+            newMonth = dtMonth.AddMonths(i)
+            combo_month.Items.Add(newMonth.ToString("MMMM"))
         Next
-        xyz = Convert.ToDateTime(Now)
-        combo_month.SelectedItem = xyz.ToString("MMMM")
+        dtMonth = Convert.ToDateTime(Now)
+        combo_month.SelectedItem = dtMonth.ToString("MMMM")
 
-        ct = Now
+        dtCurrentTime = Now
         Dim time As String
         Dim oTime As DateTime = Convert.ToDateTime("1/1/2000")
         Do
@@ -1223,7 +1217,7 @@ Public Class FrmSendSMS
         Loop
 
         For i As Integer = 0 To combo_Times.Items.Count - 1
-            If CDate(combo_Times.Items(i)) >= TimeValue(ct) Then
+            If CDate(combo_Times.Items(i)) >= TimeValue(dtCurrentTime) Then
                 combo_Times.SelectedIndex = i
                 Exit For
             End If
@@ -1338,12 +1332,12 @@ Public Class FrmSendSMS
                 ReDim Preserve msg_Text_Template(intCntr)
                 msg_Text_Template(intCntr) = Mid(aryMsgNames(intCntr), InStr(1, aryMsgNames(intCntr), "|msg_name|") + 10, Len(aryMsgNames(intCntr)))
             Next
-            Dim aryMsgNames2() As String = Split(strResponse, "|SenderIDs_Data|")
-            Dim aryMsgNames3() As String = Split(aryMsgNames2(1), "|sid|")
+            Dim arySenderData() As String = Split(strResponse, "|SenderIDs_Data|")
+            Dim arySenderIDs() As String = Split(arySenderData(1), "|sid|")
 
 
-            For intCntr = 0 To UBound(aryMsgNames3) - 1
-                Combo_SenderID.Items.Add(Replace(aryMsgNames3(intCntr), "|sid|", ""))
+            For intCntr = 0 To UBound(arySenderIDs) - 1
+                Combo_SenderID.Items.Add(Replace(arySenderIDs(intCntr), "|sid|", ""))
             Next
 
             If intCntr = 1 Then
@@ -1356,12 +1350,12 @@ Public Class FrmSendSMS
             End If
         End If
         If InStr(1, strResponse, "|SenderIDs_Data|") Then
-            Dim aryMsgNames2() As String = Split(strResponse, "|SenderIDs_Data|")
-            Dim aryMsgNames3() As String = Split(aryMsgNames2(1), "|sid|")
+            Dim arySenderData() As String = Split(strResponse, "|SenderIDs_Data|")
+            Dim arySenderIDs() As String = Split(arySenderData(1), "|sid|")
             ' The template part above has listed them already.
             Combo_SenderID.Items.Clear()
-            For intCntr = 0 To UBound(aryMsgNames3) - 1
-                Combo_SenderID.Items.Add(Replace(aryMsgNames3(intCntr), "|sid|", ""))
+            For intCntr = 0 To UBound(arySenderIDs) - 1
+                Combo_SenderID.Items.Add(Replace(arySenderIDs(intCntr), "|sid|", ""))
             Next
 
             If intCntr = 1 Then
@@ -1411,7 +1405,7 @@ Public Class FrmSendSMS
             FrmlngnObj.ShowDialog()
         End If
 
-        If (SaveMsgChkBox.Checked = "true") Then
+        If (SaveMsgChkBox.Checked = True) Then
             txt_MsgName.Visible = True
             SaveMsgBtn.Visible = True
             txt_MsgName.Text = "Enter Msg Name"
@@ -1529,7 +1523,7 @@ Public Class FrmSendSMS
     End Sub
 
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Disp_send_btn.Click
+    Private Sub Disp_send_btn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Disp_send_btn.Click
         If IsUserLoggedIn = False Then
             Dim FrmlngnObj As New FrmLogin                     ' Open Login Form
             FrmlngnObj.ShowDialog()
